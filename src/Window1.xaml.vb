@@ -90,17 +90,17 @@ Partial Public Class Window1
         ' rather than the last dragged one.
         pt = Eff.GetValue(TiltEffect.Pt1Property)
         ' The stored fraction is scaled by the new size so the handle follows the image when the
-        ' window is resized.
-        Border1.Margin = New Thickness(Grid1.ActualWidth * pt.X, Grid1.ActualHeight * pt.Y, 0, 0)
+        ' window is resized, less 5 so that the handle's centre lies on the point, as in MouseMove.
+        Border1.Margin = New Thickness(Grid1.ActualWidth * pt.X - 5, Grid1.ActualHeight * pt.Y - 5, 0, 0)
 
         pt = Eff.GetValue(TiltEffect.Pt2Property)
-        Border2.Margin = New Thickness(Grid1.ActualWidth * pt.X, Grid1.ActualHeight * pt.Y, 0, 0)
+        Border2.Margin = New Thickness(Grid1.ActualWidth * pt.X - 5, Grid1.ActualHeight * pt.Y - 5, 0, 0)
 
         pt = Eff.GetValue(TiltEffect.Pt3Property)
-        Border3.Margin = New Thickness(Grid1.ActualWidth * pt.X, Grid1.ActualHeight * pt.Y, 0, 0)
+        Border3.Margin = New Thickness(Grid1.ActualWidth * pt.X - 5, Grid1.ActualHeight * pt.Y - 5, 0, 0)
 
         pt = Eff.GetValue(TiltEffect.Pt4Property)
-        Border4.Margin = New Thickness(Grid1.ActualWidth * pt.X, Grid1.ActualHeight * pt.Y, 0, 0)
+        Border4.Margin = New Thickness(Grid1.ActualWidth * pt.X - 5, Grid1.ActualHeight * pt.Y - 5, 0, 0)
 
     End Sub
 
