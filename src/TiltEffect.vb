@@ -7,14 +7,12 @@
 Public Class TiltEffect
     Inherits Effects.ShaderEffect
 
-    '*******************************************************
     ''' <summary>
     ''' The element's own rendering on sampler register s0. Its default, the implicit input, is
     ''' what Window1 wants, so nothing sets it.
     ''' </summary>
     Public Shared ReadOnly InputProperty As DependencyProperty = RegisterPixelShaderSamplerProperty("Input", GetType(TiltEffect), 0)
 
-    '*******************************************************
     ''' <summary>
     ''' The corners, in constant registers c0 to c3. The defaults are the element's own corners,
     ''' so the picture shows unchanged until a handle or an animation moves one.
